@@ -2,7 +2,7 @@ Imports System.Collections.Specialized
 Imports System.Data.Common
 Imports System.Data.SqlClient
 
-Partial Class ApplicationServicesedit
+Partial Public Class ApplicationServicesedit
     Inherits AspNetMaker9_Travel_System_Centralized
 
     Public ApplicationServices_edit As cApplicationServices_edit

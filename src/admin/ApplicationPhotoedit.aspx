@@ -1,4 +1,4 @@
-<%@ Page Language="VB" MasterPageFile="masterpage.master" CodeFile="ApplicationPhotoedit.aspx.vb" Inherits="ApplicationPhotoedit" ResponseEncoding="utf-8" ValidateRequest="False" UICulture="En-US" Culture="En-US" %>
+<%@ Page Language="VB" MasterPageFile="masterpage.master" CodeBehind="ApplicationPhotoedit.aspx.vb" Inherits="ApplicationPhotoedit" ResponseEncoding="utf-8" ValidateRequest="False" UICulture="En-US" Culture="En-US" %>
 <%@ Import Namespace="AspNetMaker9_Travel_System_Centralized" %>
 <asp:Content ID="ewContent" ContentPlaceHolderId="Content" Runat="Server">
     <script language="JavaScript" type="text/javascript">

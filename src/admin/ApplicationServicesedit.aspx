@@ -1,4 +1,4 @@
-<%@ Page ClassName="ApplicationServicesedit" Language="vb" EnableSessionState="False" MasterPageFile="masterpage.master" CodeFile="ApplicationServicesedit.aspx.vb" Inherits="ApplicationServicesedit" CodePage="65001" %>
+<%@ Page ClassName="ApplicationServicesedit" Language="vb" MasterPageFile="masterpage.master" CodeBehind="../application_serviceedit.aspx.vb" Inherits="ApplicationServicesedit" CodePage="65001" %>
 <asp:Content ID="Content1" Runat="server" ContentPlaceHolderID="Content">
 <script type="text/javascript">
 <!--
@@ -53,6 +53,7 @@ ApplicationServices_edit.ShowMessage()
 <form name="ApplicationServices_edit" id="ApplicationServices_edit" action="<%= ew_CurrentPage() %>" method="post" onsubmit="return ApplicationServices_edit.Validate(this);">
 <p>
 <input type="hidden" name="t" id="t" value="ApplicationServices">
+<input type="hidden" name="a_edit" id="a_edit" value="U">
 <table cellspacing="0" class="ewGrid">
 	<tr>
 		<td>

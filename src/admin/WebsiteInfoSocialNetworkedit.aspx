@@ -1,5 +1,5 @@
 <%@ Register TagPrefix="uc1" TagName="ewmenu" src="ewmenu.ascx" %>
-<%@ Page Language="vb" validateRequest="false" CodePage="65001" MasterPageFile="masterpage.master" AutoEventWireup="false" CodeFile="WebsiteInfoSocialNetworkedit.aspx.vb" Inherits="WebsiteInfoSocialNetworkedit" %>
+<%@ Page Language="vb" validateRequest="false" CodePage="65001" MasterPageFile="masterpage.master" AutoEventWireup="false" CodeBehind="WebsiteInfoSocialNetworkedit.aspx.vb" Inherits="WebsiteInfoSocialNetworkedit" %>
 <asp:Content id="Content" ContentPlaceHolderID="Content" runat="Server">
 <script type="text/javascript">
 <!--
@@ -59,6 +59,7 @@ WebsiteInfoSocialNetwork_edit.ValidateRequired = true; // uses JavaScript valida
 <% WebsiteInfoSocialNetwork_edit.ShowPageHeader() %>
 <% WebsiteInfoSocialNetwork_edit.ShowMessage %>
 <form method="post" name="WebsiteInfoSocialNetwork_edit" id="WebsiteInfoSocialNetwork_edit" action="?">
+<input type="hidden" name="a_edit" id="a_edit" value="U">
 <div class="ewEditDiv"><!-- page* -->
 <table class="aspnetmaker">
 <% If WebsiteInfoSocialNetwork.SocialNetworkID.Visible Then ' SocialNetworkID %>
