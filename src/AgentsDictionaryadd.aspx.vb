@@ -34,64 +34,6 @@ Partial Public Class AgentsDictionaryadd
         Public PageHeader As String = ""
         Public PageFooter As String = ""
 
-        ' Message
-        Public Property Message() As String
-            Get
-                Return Convert.ToString(ew_Session("Travel_System_Centralized_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMsg As String = Convert.ToString(ew_Session("Travel_System_Centralized_Message"))
-                ew_AddMessage(sMsg, v)
-                ew_Session("Travel_System_Centralized_Message") = sMsg
-            End Set
-        End Property
-
-        ' Failure message
-        Public Property FailureMessage() As String
-            Get
-                Return Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMsg As String = Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
-                ew_AddMessage(sMsg, v)
-                ew_Session("Travel_System_Centralized_Failure_Message") = sMsg
-            End Set
-        End Property
-
-        ' Success message
-        Public Property SuccessMessage() As String
-            Get
-                Return Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMsg As String = Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
-                ew_AddMessage(sMsg, v)
-                ew_Session("Travel_System_Centralized_Success_Message") = sMsg
-            End Set
-        End Property
-
-        ' Show message
-        Public Sub ShowMessage()
-            Dim msg As String = Message
-            Message_Showing(msg, "")
-            If ew_NotEmpty(msg) Then
-                ew_Write("<p class=""ewMessage"">" & msg & "</p>")
-                ew_Session("Travel_System_Centralized_Message") = "" ' Clear message in Session
-            End If
-            msg = SuccessMessage
-            Message_Showing(msg, "success")
-            If ew_NotEmpty(msg) Then
-                ew_Write("<p class=""ewSuccessMessage"">" & msg & "</p>")
-                ew_Session("Travel_System_Centralized_Success_Message") = "" ' Clear message in Session
-            End If
-            msg = FailureMessage
-            Message_Showing(msg, "failure")
-            If ew_NotEmpty(msg) Then
-                ew_Write("<p class=""ewErrorMessage"">" & msg & "</p>")
-                ew_Session("Travel_System_Centralized_Failure_Message") = "" ' Clear message in Session
-            End If
-        End Sub
-
         ' Show Page Header
         Public Sub ShowPageHeader()
             Dim sHeader As String = PageHeader
@@ -382,11 +324,6 @@ Partial Public Class AgentsDictionaryadd
 
         ' Page Redirecting event
         Sub Page_Redirecting(ByRef url As String)
-        End Sub
-
-        ' Message Showing event
-        ' type = ""|"success"|"failure"
-        Sub Message_Showing(ByRef msg As String, ByVal type As String)
         End Sub
 
         ' Page Data Rendering event

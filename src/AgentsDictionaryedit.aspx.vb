@@ -33,62 +33,6 @@ Partial Public Class AgentsDictionaryedit
         Public PageHeader As String = ""
         Public PageFooter As String = ""
 
-        ' Properties
-        Public Property Message() As String
-            Get
-                Return Convert.ToString(ew_Session("Travel_System_Centralized_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Message"))
-                ew_AddMessage(sMessage, v)
-                ew_Session("Travel_System_Centralized_Message") = sMessage
-            End Set
-        End Property
-
-        Public Property FailureMessage() As String
-            Get
-                Return Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
-                ew_AddMessage(sMessage, v)
-                ew_Session("Travel_System_Centralized_Failure_Message") = sMessage
-            End Set
-        End Property
-
-        Public Property SuccessMessage() As String
-            Get
-                Return Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
-                ew_AddMessage(sMessage, v)
-                ew_Session("Travel_System_Centralized_Success_Message") = sMessage
-            End Set
-        End Property
-
-        ' Message display
-        Public Sub ShowMessage()
-            Dim sMessage As String = Message
-            Message_Showing(sMessage, "")
-            If ew_NotEmpty(sMessage) Then
-                ew_Write("<p class=""ewMessage"">" & sMessage & "</p>")
-                ew_Session("Travel_System_Centralized_Message") = ""
-            End If
-            sMessage = SuccessMessage
-            Message_Showing(sMessage, "success")
-            If ew_NotEmpty(sMessage) Then
-                ew_Write("<p class=""ewSuccessMessage"">" & sMessage & "</p>")
-                ew_Session("Travel_System_Centralized_Success_Message") = ""
-            End If
-            sMessage = FailureMessage
-            Message_Showing(sMessage, "failure")
-            If ew_NotEmpty(sMessage) Then
-                ew_Write("<p class=""ewErrorMessage"">" & sMessage & "</p>")
-                ew_Session("Travel_System_Centralized_Failure_Message") = ""
-            End If
-        End Sub
-
         ' Show Page Header
         Public Sub ShowPageHeader()
             Dim sHeader As String = PageHeader
@@ -387,11 +331,6 @@ Partial Public Class AgentsDictionaryedit
 
         ' Page Redirecting event
         Public Sub Page_Redirecting(ByRef url As String)
-        End Sub
-
-        ' Message Showing event
-        ' Type = "" | "success" | "failure"
-        Public Sub Message_Showing(ByRef msg As String, ByVal type As String)
         End Sub
 
         ' Page Data Rendering event

@@ -28,43 +28,6 @@ Partial Public Class WebsiteInfoSocialNetworkedit
         Public PageHeader As String = ""
         Public PageFooter As String = ""
 
-        ' Messages
-        Public Property FailureMessage() As String
-            Get
-                Return CStr(ew_Session("Travel_System_Centralized_Failure_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
-                ew_AddMessage(sMessage, v)
-                ew_Session("Travel_System_Centralized_Failure_Message") = sMessage
-            End Set
-        End Property
-
-        Public Property SuccessMessage() As String
-            Get
-                Return CStr(ew_Session("Travel_System_Centralized_Success_Message"))
-            End Get
-            Set(ByVal v As String)
-                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
-                ew_AddMessage(sMessage, v)
-                ew_Session("Travel_System_Centralized_Success_Message") = sMessage
-            End Set
-        End Property
-
-        Public Sub ShowMessage()
-            ShowMessage("Travel_System_Centralized_Message", "ewMessage")
-            ShowMessage("Travel_System_Centralized_Success_Message", "ewSuccessMessage")
-            ShowMessage("Travel_System_Centralized_Failure_Message", "ewErrorMessage")
-        End Sub
-
-        Private Sub ShowMessage(ByVal sKey As String, ByVal sClass As String)
-            Dim sMessage As String = Convert.ToString(ew_Session(sKey))
-            If ew_NotEmpty(sMessage) Then
-                ew_Write("<p class=""" & sClass & """>" & sMessage & "</p>")
-                ew_Session(sKey) = ""
-            End If
-        End Sub
-
         Public Sub ShowPageHeader()
             If ew_NotEmpty(PageHeader) Then ew_Write("<p class=""aspnetmaker"">" & PageHeader & "</p>")
         End Sub

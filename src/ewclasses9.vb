@@ -45,6 +45,53 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
         Public Function CurrentUserID() As Object
             Return Security.CurrentUserID
         End Function
+
+        ' Messages, kept in session until shown
+        Public Property Message() As String
+            Get
+                Return Convert.ToString(ew_Session(EW_PROJECT_NAME & "_Message"))
+            End Get
+            Set(ByVal v As String)
+                AddMessage("_Message", v)
+            End Set
+        End Property
+
+        Public Property FailureMessage() As String
+            Get
+                Return Convert.ToString(ew_Session(EW_PROJECT_NAME & "_Failure_Message"))
+            End Get
+            Set(ByVal v As String)
+                AddMessage("_Failure_Message", v)
+            End Set
+        End Property
+
+        Public Property SuccessMessage() As String
+            Get
+                Return Convert.ToString(ew_Session(EW_PROJECT_NAME & "_Success_Message"))
+            End Get
+            Set(ByVal v As String)
+                AddMessage("_Success_Message", v)
+            End Set
+        End Property
+
+        Private Sub AddMessage(ByVal key As String, ByVal v As String)
+            Dim sMessage As String = Convert.ToString(ew_Session(EW_PROJECT_NAME & key))
+            ew_AddMessage(sMessage, v)
+            ew_Session(EW_PROJECT_NAME & key) = sMessage
+        End Sub
+
+        Public Sub ShowMessage()
+            WriteMessage("_Message", "ewMessage")
+            WriteMessage("_Success_Message", "ewSuccessMessage")
+            WriteMessage("_Failure_Message", "ewErrorMessage")
+        End Sub
+
+        Private Sub WriteMessage(ByVal key As String, ByVal cls As String)
+            Dim sMessage As String = Convert.ToString(ew_Session(EW_PROJECT_NAME & key))
+            If ew_Empty(sMessage) Then Return
+            ew_Write("<p class=""" & cls & """>" & sMessage & "</p>")
+            ew_Session(EW_PROJECT_NAME & key) = ""
+        End Sub
     End Class
 
     '

@@ -24,7 +24,6 @@ Partial Public Class login
         Implements IDisposable
 
         Public sUsername As String = ""
-        Public FailureMessage As String = ""
 
         Public Sub New(ByVal APage As AspNetMaker9_Travel_System_Centralized)
             m_ParentPage = APage
@@ -36,10 +35,6 @@ Partial Public Class login
             If Conn Is Nothing Then Conn = New cConnection()
             Security = New cAdvancedSecurity(Me)
             ObjForm = New cFormObj()
-        End Sub
-
-        Public Sub ShowMessage()
-            If ew_NotEmpty(FailureMessage) Then ew_Write("<p class=""ewErrorMessage"">" & FailureMessage & "</p>")
         End Sub
 
         ' Check the posted login, keep it in a cookie if asked, then back to the last URL

@@ -33,7 +33,9 @@ Public Class Site
     ' Stops the processes start.sh started, by the ids it kept
     Public Sub Dispose() Implements IDisposable.Dispose
         Run("start.sh", "stop")
-        File.Delete(DbPath)
+        For Each sFile As String In {DbPath, DbPath & "-wal", DbPath & "-shm"}
+            File.Delete(sFile)
+        Next
     End Sub
 
     Public Function Scalar(sql As String) As String
