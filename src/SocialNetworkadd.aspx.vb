@@ -787,26 +787,26 @@ Partial Public Class SocialNetworkadd
             ' Call Row Inserting event
             bInsertRow = SocialNetwork.Row_Inserting(RsOld, rsNew)
             If bInsertRow Then
-                ' The file is written only when an upload value exists. The third argument is True
-                ' only when the new name matches the stored one.
-                If Not IsDBNull(SocialNetwork.SocialNetworkIcon.Upload.Value) Then
-                    If ew_SameText(SocialNetwork.SocialNetworkIcon.Upload.FileName, SocialNetwork.SocialNetworkIcon.Upload.DbValue) Then
-                        SocialNetwork.SocialNetworkIcon.Upload.SaveToFile(SocialNetwork.SocialNetworkIcon.UploadPath, rsNew("SocialNetworkIcon"), True)
-                        ' Clearing DbValue after overwriting a file of the same name keeps the
-                        ' delete step below from removing the file just written.
-                        SocialNetwork.SocialNetworkIcon.Upload.DbValue = ""
-                    Else
-                        SocialNetwork.SocialNetworkIcon.Upload.SaveToFile(SocialNetwork.SocialNetworkIcon.UploadPath, rsNew("SocialNetworkIcon"), False)
-                    End If
-                End If
-                ' For update or remove, the previous file named in DbValue is deleted. When it was
-                ' cleared above, nothing is deleted.
-                If SocialNetwork.SocialNetworkIcon.Upload.Action = "2" OrElse SocialNetwork.SocialNetworkIcon.Upload.Action = "3" Then
-                    If ew_NotEmpty(SocialNetwork.SocialNetworkIcon.Upload.DbValue) Then
-                        ew_DeleteFile(ew_UploadPathEx(True, SocialNetwork.SocialNetworkIcon.UploadPath) & SocialNetwork.SocialNetworkIcon.Upload.DbValue)
-                    End If
-                End If
                 Try
+                    ' The file is written only when an upload value exists. The third argument is True
+                    ' only when the new name matches the stored one.
+                    If Not IsDBNull(SocialNetwork.SocialNetworkIcon.Upload.Value) Then
+                        If ew_SameText(SocialNetwork.SocialNetworkIcon.Upload.FileName, SocialNetwork.SocialNetworkIcon.Upload.DbValue) Then
+                            SocialNetwork.SocialNetworkIcon.Upload.SaveToFile(SocialNetwork.SocialNetworkIcon.UploadPath, rsNew("SocialNetworkIcon"), True)
+                            ' Clearing DbValue after overwriting a file of the same name keeps the
+                            ' delete step below from removing the file just written.
+                            SocialNetwork.SocialNetworkIcon.Upload.DbValue = ""
+                        Else
+                            SocialNetwork.SocialNetworkIcon.Upload.SaveToFile(SocialNetwork.SocialNetworkIcon.UploadPath, rsNew("SocialNetworkIcon"), False)
+                        End If
+                    End If
+                    ' For update or remove, the previous file named in DbValue is deleted. When it was
+                    ' cleared above, nothing is deleted.
+                    If SocialNetwork.SocialNetworkIcon.Upload.Action = "2" OrElse SocialNetwork.SocialNetworkIcon.Upload.Action = "3" Then
+                        If ew_NotEmpty(SocialNetwork.SocialNetworkIcon.Upload.DbValue) Then
+                            ew_DeleteFile(ew_UploadPathEx(True, SocialNetwork.SocialNetworkIcon.UploadPath) & SocialNetwork.SocialNetworkIcon.Upload.DbValue)
+                        End If
+                    End If
                     SocialNetwork.Insert(rsNew)
                     bAddRow = True
                 Catch ex As Exception

@@ -143,7 +143,7 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
     End Function
 
     Public Shared Function ew_CheckInteger(ByVal value As Object) As Boolean
-        Return ew_Empty(value) OrElse Regex.IsMatch(Convert.ToString(value), "^[+-]?\d+$")
+        Return ew_Empty(value) OrElse Regex.IsMatch(Convert.ToString(value), "^[+-]?[0-9]+$")
     End Function
 
     Public Shared Function ew_CurrentDateTime() As DateTime

@@ -34,11 +34,22 @@ Public Class ApplicationPhotoTests
     <Theory>
     <InlineData("", "1", "Please enter required field - Name (Arabic)")>
     <InlineData("Name", "x", "Incorrect integer")>
+    <InlineData("Name", "٣", "Incorrect integer")>
     Public Sub WrongValuesGiveMessageAndSaveNothing(nameAr As String, sort As String, message As String)
         Dim before As String = Row()
         Dim r As HttpResponseMessage = Save(New Browser("admin"), "1", Nothing, nameAr, sort)
         Assert.Contains(message, Browser.Text(r))
         Assert.Equal(before, Row())
+    End Sub
+
+    <Fact>
+    Public Sub BrowserChecksTheFormBeforePosting()
+        Dim page As String = Browser.Text(New Browser("admin").Get("ApplicationPhotoedit.aspx?PhotoID=1"))
+        Dim sKeep As String = "a_Photo: {length: 1, 0: {type: 'radio', checked: true}}, x_Photo: '', x_ApplicationID: '3', x_Name_EN: ''"
+        Dim sRefused As String = Browser.Submit(page, sKeep & ", x_Name_AR: '', x_Sort: '1'")
+        Assert.StartsWith("Please enter required field - ", sRefused)
+        Assert.EndsWith("=false", sRefused)
+        Assert.Equal("=true", Browser.Submit(page, sKeep & ", x_Name_AR: 'Name', x_Sort: '1'"))
     End Sub
 
     <Fact>

@@ -40,7 +40,7 @@ Public Class ApplicationServicesTests
         Dim b As New Browser()
         Assert.Equal("/admin/login.aspx", Browser.Location(b.Get("ApplicationServicesedit.aspx?ApplicationServiceID=1")))
         Assert.Contains("Incorrect user name or password", Browser.Text(b.Post("login.aspx", "username", "admin", "password", "wrong")))
-        Assert.Equal("/admin/ApplicationServicesedit.aspx?ApplicationServiceID=1", Browser.Location(b.Post("login.aspx", "username", "admin", "password", "admin")))
+        Assert.Equal("/admin/ApplicationServicesedit.aspx?ApplicationServiceID=1", Browser.Location(b.Post("login.aspx", "username", "Admin", "password", "admin")))
         Assert.Equal(HttpStatusCode.OK, b.Get("ApplicationServicesedit.aspx?ApplicationServiceID=1").StatusCode)
     End Sub
 

@@ -35,6 +35,7 @@ Public Class SocialNetworkTests
     <InlineData("No icon", Nothing, 0, "Please enter required field - Social Network Icon")>
     <InlineData("Wrong type", "a.exe", 12, "File type is not allowed.")>
     <InlineData("Too large", "a.png", 2000001, "Max. file size (2000000 bytes) exceeded.")>
+    <InlineData("Long file name", "nnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnnn.png", 12, "too long")>
     Public Sub RefusedAddGivesMessageAndStoresNothing(name As String, fileName As String, size As Integer, message As String)
         Dim r As HttpResponseMessage = Add(New Browser("admin"), name, fileName, New Byte(size - 1) {})
         Assert.Equal(HttpStatusCode.OK, r.StatusCode)

@@ -33,6 +33,15 @@ Public Class WebsiteInfoSocialNetworkTests
     End Sub
 
     <Fact>
+    Public Sub BrowserChecksTheFormBeforePosting()
+        Dim page As String = Browser.Text(New Browser("admin").Get("WebsiteInfoSocialNetworkedit.aspx?ID=1"))
+        Dim sRefused As String = Browser.Submit(page, "x_SocialNetworkID: '1', x_Link: '', x_Sort: '1'")
+        Assert.StartsWith("Please enter required field - ", sRefused)
+        Assert.EndsWith("=false", sRefused)
+        Assert.Equal("=true", Browser.Submit(page, "x_SocialNetworkID: '1', x_Link: 'https://example.com/x', x_Sort: '1'"))
+    End Sub
+
+    <Fact>
     Public Sub UnknownKeyGoesToList()
         Assert.Equal("/admin/WebsiteInfoSocialNetworklist.aspx", Browser.Location(New Browser("admin").Get("WebsiteInfoSocialNetworkedit.aspx?ID=999")))
     End Sub

@@ -6,12 +6,12 @@
         var ApplicationPhoto_edit = new ew_Form("ApplicationPhoto_edit");
 
 // Validate form
-ApplicationPhoto_edit.Validate = function() {
+ApplicationPhoto_edit.Validate = function(fobj) {
 	if (!this.ValidateRequired)
 		return true;
 	var i, elm, aelm, infix;
 	var rowcnt = 0;
-	for (i = 0; i < rowcnt; i++) {
+	for (i = 0; i <= rowcnt; i++) {
 		infix = (rowcnt > 0) ? "_" + String(i) : "";
 	elm = fobj.elements["x" + infix + "_ApplicationID"];
 		if (elm && !ew_HasValue(elm))
@@ -34,6 +34,7 @@ ApplicationPhoto_edit.Validate = function() {
 	// Fire Form_CustomValidate event
 	if (!this.Form_CustomValidate(fobj))
 		return false;
+	}
 	return true;
 }
 

@@ -6,7 +6,7 @@
 var WebsiteInfoSocialNetwork_edit = new ew_Form("WebsiteInfoSocialNetwork_edit");
 
 // Validate form
-WebsiteInfoSocialNetwork_edit.Validate = function() {
+WebsiteInfoSocialNetwork_edit.Validate = function(fobj) {
 	if (!this.ValidateRequired)
 		return true; // ignore validation
 	var i, elm, aelm, infix;
@@ -58,7 +58,7 @@ WebsiteInfoSocialNetwork_edit.ValidateRequired = true; // uses JavaScript valida
 <p class="aspnetmaker"><a href="<%=  WebsiteInfoSocialNetwork.ReturnUrl %>"><%= Language.Phrase("GoBack")%></a></p>
 <% WebsiteInfoSocialNetwork_edit.ShowPageHeader() %>
 <% WebsiteInfoSocialNetwork_edit.ShowMessage %>
-<form method="post" name="WebsiteInfoSocialNetwork_edit" id="WebsiteInfoSocialNetwork_edit" action="?">
+<form method="post" name="WebsiteInfoSocialNetwork_edit" id="WebsiteInfoSocialNetwork_edit" action="?" onsubmit="return WebsiteInfoSocialNetwork_edit.Validate(this);">
 <input type="hidden" name="a_edit" id="a_edit" value="U">
 <div class="ewEditDiv"><!-- page* -->
 <table class="aspnetmaker">
