@@ -37,6 +37,15 @@ Public Class AgentsDictionaryTests
         Assert.Equal(before, S.Scalar("SELECT group_concat(AgentName) FROM AgentsDictionary"))
     End Sub
 
+    <Theory>
+    <InlineData("AgentsDictionaryadd.aspx")>
+    <InlineData("AgentsDictionaryedit.aspx?DictionaryID=1")>
+    Public Sub BrowserChecksTheFormBeforePosting(url As String)
+        Dim page As String = Browser.Text(New Browser("admin").Get(url))
+        Assert.Equal("Incorrect integer=false", Browser.Submit(page, "x_AgentID: '1', x_LanguageID: 'two', x_AgentName: 'Agent'"))
+        Assert.Equal("=true", Browser.Submit(page, "x_AgentID: '1', x_LanguageID: '2', x_AgentName: 'Agent'"))
+    End Sub
+
     <Fact>
     Public Sub UnknownKeyGoesToList()
         Assert.Equal("/admin/AgentsDictionarylist.aspx", Browser.Location(New Browser("admin").Get("AgentsDictionaryedit.aspx?DictionaryID=999")))

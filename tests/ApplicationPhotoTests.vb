@@ -46,9 +46,7 @@ Public Class ApplicationPhotoTests
     Public Sub BrowserChecksTheFormBeforePosting()
         Dim page As String = Browser.Text(New Browser("admin").Get("ApplicationPhotoedit.aspx?PhotoID=1"))
         Dim sKeep As String = "a_Photo: {length: 1, 0: {type: 'radio', checked: true}}, x_Photo: '', x_ApplicationID: '3', x_Name_EN: ''"
-        Dim sRefused As String = Browser.Submit(page, sKeep & ", x_Name_AR: '', x_Sort: '1'")
-        Assert.StartsWith("Please enter required field - ", sRefused)
-        Assert.EndsWith("=false", sRefused)
+        Assert.Equal("Please enter required field - Name (Arabic)=false", Browser.Submit(page, sKeep & ", x_Name_AR: '', x_Sort: '1'"))
         Assert.Equal("=true", Browser.Submit(page, sKeep & ", x_Name_AR: 'Name', x_Sort: '1'"))
     End Sub
 

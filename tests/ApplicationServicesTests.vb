@@ -31,6 +31,13 @@ Public Class ApplicationServicesTests
     End Sub
 
     <Fact>
+    Public Sub BrowserChecksTheFormBeforePosting()
+        Dim page As String = Browser.Text(New Browser("admin").Get("ApplicationServicesedit.aspx?ApplicationServiceID=1"))
+        Assert.Equal("Please enter required field - Service Name=false", Browser.Submit(page, "x_ApplicationID: '2', x_ServiceName: '', x_ServiceDescription: 'Described'"))
+        Assert.Equal("=true", Browser.Submit(page, "x_ApplicationID: '2', x_ServiceName: 'Name', x_ServiceDescription: 'Described'"))
+    End Sub
+
+    <Fact>
     Public Sub UnknownKeyGoesToList()
         Assert.Equal("/admin/ApplicationServiceslist.aspx", Browser.Location(New Browser("admin").Get("ApplicationServicesedit.aspx?ApplicationServiceID=999")))
     End Sub

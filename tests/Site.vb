@@ -89,16 +89,18 @@ Public Class Browser
         Return r.Content.ReadAsStringAsync().Result
     End Function
 
-    ' Runs the page's scripts after ew.js in node, then its form's onsubmit on the given fields (a JS object literal); returns the alerts and the result
+    ' Runs the page's scripts after ew.js in node, then its form's onsubmit, in a browser's handler scope, on the given fields (a JS object literal); returns the alerts and the result
     Public Shared Function Submit(page As String, fields As String) As String
         Dim js As New System.Text.StringBuilder("var alerts = [], form = {id: """ & Regex.Match(page, "<form[^>]* id=""([^""]*)""").Groups(1).Value & """, elements: {}};" & vbLf)
         js.Append("function alert(m) { alerts.push(m); }" & vbLf & "var document = {getElementById: function() { return form; }};" & vbLf)
+        js.Append("function jQuery(e) { var a = e.tagName ? [e] : Array.prototype.slice.call(e); return {filter: function() { a = a.filter(function(x) { return x.checked || x.type == ""hidden""; }); return this; }, val: function() { return a.length ? a[0].value : undefined; }}; }" & vbLf)
         js.Append(File.ReadAllText(Path.Combine(Site.Root, "src", "admin", "ew.js")) & vbLf)
         For Each m As Match In Regex.Matches(page, "<script(?![^>]*src=)[^>]*>([\s\S]*?)</script>")
             js.Append(m.Groups(1).Value & vbLf)
         Next
-        js.Append("var f = {" & fields & "};" & vbLf & "for (var k in f) form.elements[k] = typeof f[k] == ""string"" ? {type: ""text"", value: f[k], form: form} : f[k];" & vbLf)
-        js.Append("var r = (function() { " & Regex.Match(page, "<form[^>]* onsubmit=""([^""]*)""").Groups(1).Value & " }).call(form);" & vbLf & "console.log(alerts.join(""|"") + ""="" + r);" & vbLf)
+        js.Append("var f = {" & fields & "};" & vbLf & "for (var k in f) form.elements[k] = typeof f[k] == ""string"" ? {tagName: ""INPUT"", type: ""text"", value: f[k], form: form} : f[k];" & vbLf)
+        js.Append("document[""" & Regex.Match(page, "<form[^>]* name=""([^""]*)""").Groups(1).Value & """] = form;" & vbLf)
+        js.Append("var r; with (document) with (form) r = (function() { " & Regex.Match(page, "<form[^>]* onsubmit=""([^""]*)""").Groups(1).Value & " }).call(form);" & vbLf & "console.log(alerts.join(""|"") + ""="" + r);" & vbLf)
         Dim psi As New ProcessStartInfo("node", "-") With {.RedirectStandardInput = True, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
             p.StandardInput.Write(js.ToString())

@@ -56,6 +56,14 @@ Public Class SocialNetworkTests
     End Sub
 
     <Fact>
+    Public Sub BrowserChecksTheFormBeforePosting()
+        Dim page As String = Browser.Text(New Browser("admin").Get("SocialNetworkadd.aspx"))
+        Dim sIcon As String = "a_SocialNetworkIcon: {tagName: 'INPUT', type: 'hidden', value: '3'}, x_SocialNetworkName: 'Name'"
+        Assert.Equal("Please enter required field - Social Network Icon=false", Browser.Submit(page, sIcon & ", x_SocialNetworkIcon: ''"))
+        Assert.Equal("=true", Browser.Submit(page, sIcon & ", x_SocialNetworkIcon: 'a.png'"))
+    End Sub
+
+    <Fact>
     Public Sub UserWithoutAddRightGoesToList()
         Assert.Equal("/admin/SocialNetworklist.aspx", Browser.Location(New Browser("guest").Get("SocialNetworkadd.aspx")))
     End Sub

@@ -35,9 +35,7 @@ Public Class WebsiteInfoSocialNetworkTests
     <Fact>
     Public Sub BrowserChecksTheFormBeforePosting()
         Dim page As String = Browser.Text(New Browser("admin").Get("WebsiteInfoSocialNetworkedit.aspx?ID=1"))
-        Dim sRefused As String = Browser.Submit(page, "x_SocialNetworkID: '1', x_Link: '', x_Sort: '1'")
-        Assert.StartsWith("Please enter required field - ", sRefused)
-        Assert.EndsWith("=false", sRefused)
+        Assert.Equal("Please enter required field - Link=false", Browser.Submit(page, "x_SocialNetworkID: '1', x_Link: '', x_Sort: '1'"))
         Assert.Equal("=true", Browser.Submit(page, "x_SocialNetworkID: '1', x_Link: 'https://example.com/x', x_Sort: '1'"))
     End Sub
 

@@ -2,7 +2,6 @@
 <%@ Import Namespace="AspNetMaker9_Travel_System_Centralized" %>
 <asp:Content ID="ewContent" ContentPlaceHolderId="Content" Runat="Server">
     <script language="JavaScript" type="text/javascript">
-        <!--
         var ApplicationPhoto_edit = new ew_Form("ApplicationPhoto_edit");
 
 // Validate form
@@ -48,7 +47,6 @@ ApplicationPhoto_edit.Form_CustomValidate =
 
 // Use JavaScript validation or not
 ApplicationPhoto_edit.ValidateRequired = true; // uses JavaScript validation
-        -->
     </script>
 <p class="aspnetmaker"><%=Language.Phrase("Edit")%>&nbsp;<%=Language.Phrase("TblTypeTABLE")%><%=ApplicationPhoto.TableCaption%></p>
 <p class="aspnetmaker"><a href="<%=ApplicationPhoto.ReturnUrl%>"><%=Language.Phrase("GoBack")%></a></p>

@@ -1,7 +1,6 @@
 <%@ Page ClassName="ApplicationServicesedit" Language="vb" MasterPageFile="masterpage.master" CodeBehind="../application_serviceedit.aspx.vb" Inherits="ApplicationServicesedit" CodePage="65001" %>
 <asp:Content ID="Content1" Runat="server" ContentPlaceHolderID="Content">
 <script type="text/javascript">
-<!--
 var ApplicationServices_edit = new ew_Form("ApplicationServices_edit");
 
 // Validate form
@@ -37,7 +36,6 @@ ApplicationServices_edit.Form_CustomValidate =
 // Use JavaScript validation
 ApplicationServices_edit.ValidateRequired = true; // uses JavaScript validation
 
-//-->
 </script>
 <script type="text/javascript">
 <!--
@@ -50,7 +48,7 @@ ApplicationServices_edit.ValidateRequired = true; // uses JavaScript validation
 ApplicationServices_edit.ShowPageHeader()
 ApplicationServices_edit.ShowMessage()
 %>
-<form name="ApplicationServices_edit" id="ApplicationServices_edit" action="<%= ew_CurrentPage() %>" method="post" onsubmit="return ApplicationServices_edit.Validate(this);">
+<form name="ApplicationServices_edit" id="ApplicationServices_edit" action="<%= ew_CurrentPage() %>" method="post" onsubmit="return ew_ValidateForm(this);">
 <p>
 <input type="hidden" name="t" id="t" value="ApplicationServices">
 <input type="hidden" name="a_edit" id="a_edit" value="U">

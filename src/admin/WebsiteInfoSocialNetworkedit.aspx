@@ -2,7 +2,6 @@
 <%@ Page Language="vb" validateRequest="false" CodePage="65001" MasterPageFile="masterpage.master" AutoEventWireup="false" CodeBehind="WebsiteInfoSocialNetworkedit.aspx.vb" Inherits="WebsiteInfoSocialNetworkedit" %>
 <asp:Content id="Content" ContentPlaceHolderID="Content" runat="Server">
 <script type="text/javascript">
-<!--
 var WebsiteInfoSocialNetwork_edit = new ew_Form("WebsiteInfoSocialNetwork_edit");
 
 // Validate form
@@ -51,14 +50,13 @@ WebsiteInfoSocialNetwork_edit.Form_CustomValidate = function(fobj) { // DO NOT C
 }
 
 WebsiteInfoSocialNetwork_edit.ValidateRequired = true; // uses JavaScript validation
-//-->
 </script>
 
 <p><span id="ewPageCaption"><%=  Language.Phrase("Edit") %>&nbsp;<%=  Language.Phrase("TblTypeTABLE") %><%=  WebsiteInfoSocialNetwork.TableCaption %></p>
 <p class="aspnetmaker"><a href="<%=  WebsiteInfoSocialNetwork.ReturnUrl %>"><%= Language.Phrase("GoBack")%></a></p>
 <% WebsiteInfoSocialNetwork_edit.ShowPageHeader() %>
 <% WebsiteInfoSocialNetwork_edit.ShowMessage %>
-<form method="post" name="WebsiteInfoSocialNetwork_edit" id="WebsiteInfoSocialNetwork_edit" action="?" onsubmit="return WebsiteInfoSocialNetwork_edit.Validate(this);">
+<form method="post" name="WebsiteInfoSocialNetwork_edit" id="WebsiteInfoSocialNetwork_edit" action="?" onsubmit="return ew_ValidateForm(this);">
 <input type="hidden" name="a_edit" id="a_edit" value="U">
 <div class="ewEditDiv"><!-- page* -->
 <table class="aspnetmaker">
