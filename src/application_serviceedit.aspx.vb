@@ -381,7 +381,7 @@ Partial Public Class ApplicationServicesedit
             End Select
 
             ' Render the record
-            ApplicationServices.RowType = 3 ' Render as Edit
+            ApplicationServices.RowType = EW_ROWTYPE_EDIT ' Render as Edit
             ApplicationServices.ResetAttrs()
             RenderRow()
         End Sub
@@ -489,7 +489,7 @@ Partial Public Class ApplicationServicesedit
             ' Call Row Rendering event
             ApplicationServices.Row_Rendering()
 
-            If ApplicationServices.RowType = 1 Then ' View Row
+            If ApplicationServices.RowType = EW_ROWTYPE_VIEW Then ' View Row
 
                 ' ApplicationID
                 If ew_NotEmpty(ApplicationServices.ApplicationID.CurrentValue) Then
@@ -539,7 +539,7 @@ Partial Public Class ApplicationServicesedit
                 ApplicationServices.ServiceDescription.LinkCustomAttributes = ""
                 ApplicationServices.ServiceDescription.HrefValue = ""
                 ApplicationServices.ServiceDescription.TooltipValue = ""
-            ElseIf ApplicationServices.RowType = 3 Then ' Edit Row
+            ElseIf ApplicationServices.RowType = EW_ROWTYPE_EDIT Then ' Edit Row
 
                 ' ApplicationID
                 ApplicationServices.ApplicationID.EditCustomAttributes = ""
@@ -584,14 +584,13 @@ Partial Public Class ApplicationServicesedit
                 ' ServiceDescription
                 ApplicationServices.ServiceDescription.HrefValue = ""
             End If
-            ' Row types 2, 3 and 4 are add, edit and search. Field titles are set up only for
-            ' these.
-            If ApplicationServices.RowType = 2 OrElse ApplicationServices.RowType = 3 OrElse ApplicationServices.RowType = 4 Then ' Add / Edit / Search row
+            ' Field titles are set up only for add, edit and search rows.
+            If ApplicationServices.RowType = EW_ROWTYPE_ADD OrElse ApplicationServices.RowType = EW_ROWTYPE_EDIT OrElse ApplicationServices.RowType = EW_ROWTYPE_SEARCH Then ' Add / Edit / Search row
                 ApplicationServices.SetupFieldTitles()
             End If
 
             ' Call Row Rendered event
-            If ApplicationServices.RowType <> 6 Then 'Do Not call ROw_Rendered event for Export Record (performance)
+            If ApplicationServices.RowType <> EW_ROWTYPE_AGGREGATEINIT Then 'Do Not call ROw_Rendered event for Export Record (performance)
                 ApplicationServices.Row_Rendered()
             End If
         End Sub
