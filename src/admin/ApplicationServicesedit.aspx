@@ -1,4 +1,4 @@
-<%@ Page ClassName="ApplicationServicesedit" Language="vb" MasterPageFile="masterpage.master" CodeBehind="../application_serviceedit.aspx.vb" Inherits="ApplicationServicesedit" CodePage="65001" %>
+<%@ Page ClassName="ApplicationServicesedit" Language="vb" MasterPageFile="masterpage.master" CodeBehind="../ApplicationServicesedit.aspx.vb" Inherits="ApplicationServicesedit" CodePage="65001" %>
 <asp:Content ID="Content1" Runat="server" ContentPlaceHolderID="Content">
 <script type="text/javascript">
 var ApplicationServices_edit = new ew_Form("ApplicationServices_edit");
