@@ -19,7 +19,7 @@ Partial Public Class SocialNetworkadd
         SocialNetwork_add = New cSocialNetwork_add(Me)
         ' The page object is published before Page_Init so shared helpers can reach it during
         ' initialization.
-        AspNetMaker9_Travel_System_Centralized.CurrentPage = SocialNetwork_add
+        CurrentPage = SocialNetwork_add
 
         ' Page Init
         SocialNetwork_add.Page_Init()
@@ -27,7 +27,7 @@ Partial Public Class SocialNetworkadd
         Me.Response.Buffer = True
 
         ' Page Load
-        AspNetMaker9_Travel_System_Centralized.ew_Header(False)
+        ew_Header(False)
         SocialNetwork_add.Page_Main()
     End Sub
 
@@ -100,7 +100,7 @@ Partial Public Class SocialNetworkadd
 
         ' Show message
         Public Sub ShowMessage()
-            Dim msg, sHtml As String
+            Dim msg As String
             msg = Message
             ' Message_Showing may rewrite msg by reference before the empty check.
             Message_Showing(msg, "")
@@ -747,9 +747,7 @@ Partial Public Class SocialNetworkadd
         Function AddRow(ByVal RsOld As System.Collections.Specialized.OrderedDictionary) As Boolean
             Dim bInsertRow As Boolean = False
             Dim bAddRow As Boolean
-            Dim dr As SqlClient.SqlDataReader = Nothing
             Dim rsNew As New OrderedDictionary()
-            Dim sFilter As String = ""
             Try
 
                 ' Field SocialNetworkName

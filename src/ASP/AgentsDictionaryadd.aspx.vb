@@ -47,20 +47,20 @@ Namespace ASP
             Me.WriteUTF8ResourceString(writer, 3384, 856, True)
             ' The preceding slice ends inside a JavaScript string literal, so the caption is
             ' JS-encoded here. The next literal closes the string with ");".
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_JsEncode2(AgentsDictionary.LanguageID.FldCaption))
+            writer.Write(ew_JsEncode2(AgentsDictionary.LanguageID.FldCaption))
             ' The integer check is skipped when LanguageID is a hidden field. The "elm &&" guard
             ' also tolerates the field being absent when its row is not rendered.
             writer.Write(""");" & vbCrLf & vbTab & vbTab & "elm = fobj.elements[""x"" + infix + ""_LanguageID""];" & vbCrLf & vbTab & vbTab & "if (elm && elm.type != ""hidden"" && !ew_CheckInteger(elm.value)) // skip hidden field" & vbCrLf & vbTab & vbTab & vbTab & "return ew_OnError(this, elm, """)
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_JsEncode2(AgentsDictionary.LanguageID.FldErrMsg))
+            writer.Write(ew_JsEncode2(AgentsDictionary.LanguageID.FldErrMsg))
             writer.Write(""");" & vbCrLf & vbTab & vbTab & "elm = fobj.elements[""x"" + infix + ""_AgentName""];" & vbCrLf & vbTab & vbTab & "if (elm && !ew_HasValue(elm))" & vbCrLf & vbTab & vbTab & vbTab & "return ew_OnError(this, elm, ewLanguage.Phrase(""EnterRequiredField"") + "" - ")
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_JsEncode2(AgentsDictionary.AgentName.FldCaption))
+            writer.Write(ew_JsEncode2(AgentsDictionary.AgentName.FldCaption))
             Me.WriteUTF8ResourceString(writer, 4240, 1116, True)
             writer.Write(vbCrLf & "AgentsDictionary_add.ValidateRequired = true; // uses JavaScript validation" & vbCrLf)
             Me.WriteUTF8ResourceString(writer, 5356, 465, True)
             writer.Write(Language.Phrase("Add"))
             writer.Write("&nbsp;")
             writer.Write(Language.Phrase("TblTypeVIEW"))
-            writer.Write(CType(AgentsDictionary, AspNetMaker9_Travel_System_Centralized.cTable).TableCaption)
+            writer.Write(AgentsDictionary.TableCaption)
             writer.Write("</p>" & vbCrLf & "<p class=""aspnetmaker""><a href=""")
             writer.Write(AgentsDictionary.ReturnUrl)
             writer.Write(""">")
@@ -73,7 +73,7 @@ Namespace ASP
             ' the form, and the browser checks skip it.
             If AgentsDictionary.AgentID.Visible Then
                 writer.Write(vbCrLf & vbTab & "<tr id=""r_AgentID""")
-                writer.Write(CType(AgentsDictionary, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                writer.Write(AgentsDictionary.RowAttributes)
                 writer.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 writer.Write(AgentsDictionary.AgentID.FldCaption)
                 writer.Write("</td>" & vbCrLf & vbTab & vbTab & "<td")
@@ -88,7 +88,7 @@ Namespace ASP
             End If
             If AgentsDictionary.LanguageID.Visible Then
                 writer.Write(vbCrLf & vbTab & "<tr id=""r_LanguageID""")
-                writer.Write(CType(AgentsDictionary, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                writer.Write(AgentsDictionary.RowAttributes)
                 writer.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 writer.Write(AgentsDictionary.LanguageID.FldCaption)
                 ' Only LanguageID and AgentName carry the required marker, matching the two
@@ -106,7 +106,7 @@ Namespace ASP
             End If
             If AgentsDictionary.AgentName.Visible Then
                 writer.Write(vbCrLf & vbTab & "<tr id=""r_AgentName""")
-                writer.Write(CType(AgentsDictionary, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                writer.Write(AgentsDictionary.RowAttributes)
                 writer.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 writer.Write(AgentsDictionary.AgentName.FldCaption)
                 writer.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -123,7 +123,7 @@ Namespace ASP
                 writer.Write("</td>" & vbCrLf & vbTab & "</tr>" & vbCrLf)
             End If
             writer.Write(vbCrLf & "</table>" & vbCrLf & "</div>" & vbCrLf & "</td></tr></table>" & vbCrLf & "<p />" & vbCrLf & "<input type=""submit"" name=""btnAction"" id=""btnAction"" value=""")
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_BtnCaption(Language.Phrase("AddBtn")))
+            writer.Write(ew_BtnCaption(Language.Phrase("AddBtn")))
             writer.Write(""" />" & vbCrLf & "</form>" & vbCrLf)
             AgentsDictionary_add.ShowPageFooter()
             writer.Write(vbCrLf & "<script language=""JavaScript"" type=""text/javascript"">" & vbCrLf & "<!--" & vbCrLf & "// Write your table-specific startup script here" & vbCrLf & "// document.write(""page loaded"");" & vbCrLf & "//-->" & vbCrLf & "</script>" & vbCrLf)

@@ -141,7 +141,7 @@ Namespace ASP
         End Sub
         <System.Diagnostics.DebuggerNonUserCodeAttribute()> _
         Public Overrides Function GetTypeHashCode() As Integer
-            Return CType(696546713,Integer)
+            Return 696546713
         End Function
         <System.Diagnostics.DebuggerNonUserCodeAttribute()> _
         Public Overrides Sub ProcessRequest(ByVal context As System.Web.HttpContext)

@@ -42,9 +42,9 @@ Namespace ASP
             Me.WriteUTF8ResourceString(writer, 0, 842, True)
             ' The caption is JavaScript-encoded here. The table header cell below writes the same
             ' caption without that encoding.
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_JsEncode2(SocialNetwork.SocialNetworkName.FldCaption))
+            writer.Write(ew_JsEncode2(SocialNetwork.SocialNetworkName.FldCaption))
             Me.WriteUTF8ResourceString(writer, 842, 335, True)
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_JsEncode2(SocialNetwork.SocialNetworkIcon.FldCaption))
+            writer.Write(ew_JsEncode2(SocialNetwork.SocialNetworkIcon.FldCaption))
             Me.WriteUTF8ResourceString(writer, 1177, 1287, True)
             ' Turns on browser-side checking of required fields.
             writer.Write(vbCrLf & "SocialNetwork_add.ValidateRequired = true; // uses JavaScript validation" & vbCrLf)
@@ -52,7 +52,7 @@ Namespace ASP
             writer.Write(Language.Phrase("Add"))
             writer.Write("&nbsp;")
             writer.Write(Language.Phrase("TblTypeTABLE"))
-            writer.Write(CType(SocialNetwork, AspNetMaker9_Travel_System_Centralized.cTable).TableCaption)
+            writer.Write(SocialNetwork.TableCaption)
             writer.Write("</p>" & vbCrLf & "<p class=""aspnetmaker""><a href=""")
             writer.Write(SocialNetwork.ReturnUrl)
             writer.Write(""">")
@@ -63,7 +63,7 @@ Namespace ASP
             Me.WriteUTF8ResourceString(writer, 2923, 461, True)
             If SocialNetwork.SocialNetworkName.Visible Then
                 writer.Write(vbCrLf & vbTab & "<tr id=""r_SocialNetworkName""")
-                writer.Write(CType(SocialNetwork, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                writer.Write(SocialNetwork.RowAttributes)
                 writer.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 writer.Write(SocialNetwork.SocialNetworkName.FldCaption)
                 writer.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -80,7 +80,7 @@ Namespace ASP
             End If
             If SocialNetwork.SocialNetworkIcon.Visible Then
                 writer.Write(vbCrLf & vbTab & "<tr id=""r_SocialNetworkIcon""")
-                writer.Write(CType(SocialNetwork, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                writer.Write(SocialNetwork.RowAttributes)
                 writer.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 writer.Write(SocialNetwork.SocialNetworkIcon.FldCaption)
                 writer.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -89,7 +89,7 @@ Namespace ASP
                 writer.Write("><span id=""el_SocialNetworkIcon"">" & vbCrLf & "<div id=""old_x_SocialNetworkIcon"">" & vbCrLf)
                 ' Both branches show the current icon only when a stored value exists. Link
                 ' attributes decide whether it is wrapped in an anchor.
-                If AspNetMaker9_Travel_System_Centralized.ew_NotEmpty(SocialNetwork.SocialNetworkIcon.LinkAttributes) Then
+                If ew_NotEmpty(SocialNetwork.SocialNetworkIcon.LinkAttributes) Then
                     If Not IsDBNull(SocialNetwork.SocialNetworkIcon.Upload.DbValue) Then
                         writer.Write(vbCrLf & "<a")
                         writer.Write(SocialNetwork.SocialNetworkIcon.LinkAttributes)
@@ -129,7 +129,7 @@ Namespace ASP
                 writer.Write("</td>" & vbCrLf & vbTab & "</tr>" & vbCrLf)
             End If
             writer.Write(vbCrLf & "</table>" & vbCrLf & "</div>" & vbCrLf & "</td></tr></table>" & vbCrLf & "<p />" & vbCrLf & "<input type=""submit"" name=""btnAction"" id=""btnAction"" value=""")
-            writer.Write(AspNetMaker9_Travel_System_Centralized.ew_BtnCaption(Language.Phrase("AddBtn")))
+            writer.Write(ew_BtnCaption(Language.Phrase("AddBtn")))
             writer.Write(""" />" & vbCrLf & "</form>" & vbCrLf)
             SocialNetwork_add.ShowPageFooter()
             writer.Write(vbCrLf & "<script language=""JavaScript"" type=""text/javascript"">" & vbCrLf & "<!--" & vbCrLf & "// Write your table-specific startup script here" & vbCrLf & "// document.write(""page loaded"");" & vbCrLf & "//-->" & vbCrLf & "</script>" & vbCrLf)
