@@ -7,17 +7,17 @@ Namespace ASP
     Public Class AgentsDictionaryadd
         Inherits Global.AgentsDictionaryadd
 
-        Private Shared initialized As Boolean
-        Private Shared stringResource As Object
-        Private Shared fileDependencies As Object
+        Private Shared __initialized As Boolean
+        Private Shared __stringResource As Object
+        Private Shared __fileDependencies As Object
 
         <DebuggerNonUserCode()>
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/admin/AgentsDictionaryadd.aspx"
             ' The resource and dependency list live in shared fields, so they are loaded once and
             ' reused by every later instance of the page.
-            If Not initialized Then
-                stringResource = Me.ReadStringResource()
+            If Not __initialized Then
+                __stringResource = Me.ReadStringResource()
                 ' The array bound 5 gives six slots, 0 through 5, one for each file below.
                 Dim dependencies(5) As String
                 dependencies(0) = "~/admin/AgentsDictionaryadd.aspx"
@@ -28,19 +28,19 @@ Namespace ASP
                 dependencies(5) = "~/admin/AgentsDictionaryadd.aspx.vb"
                 ' A change to any listed file invalidates this compiled page, including the menu
                 ' control and the master page.
-                fileDependencies = Me.GetWrappedFileDependencies(dependencies)
-                initialized = True
+                __fileDependencies = Me.GetWrappedFileDependencies(dependencies)
+                __initialized = True
             End If
             ' ScriptTimeout is measured in seconds.
             Me.Server.ScriptTimeout = 30000000
         End Sub
 
         <DebuggerNonUserCode()>
-        Private Sub BuildControlContent(ctrl As Control)
-            ctrl.SetRenderMethodDelegate(New RenderMethod(AddressOf RenderContent))
+        Private Sub __BuildControlContent(ctrl As Control)
+            ctrl.SetRenderMethodDelegate(New RenderMethod(AddressOf __RenderContent))
         End Sub
 
-        Private Sub RenderContent(writer As HtmlTextWriter, parameterContainer As Control)
+        Private Sub __RenderContent(writer As HtmlTextWriter, parameterContainer As Control)
             ' The four resource slices are contiguous and must stay in step with the stored
             ' markup. For example, 3384 + 856 = 4240, 4240 + 1116 = 5356, and 5356 + 465 = 5821.
             ' Editing the static markup shifts every later offset.
@@ -130,7 +130,7 @@ Namespace ASP
         End Sub
 
         <DebuggerNonUserCode()>
-        Private Sub BuildControlTree(ctrl As AgentsDictionaryadd)
+        Private Sub __BuildControlTree(ctrl As AgentsDictionaryadd)
             ' Code page 65001 is UTF-8, matching the UTF-8 resource slices written during
             ' rendering.
             ctrl.CodePage = 65001
@@ -138,7 +138,7 @@ Namespace ASP
             ' The culture is initialized before the content template is added, so the phrases
             ' rendered later use it.
             Me.InitializeCulture()
-            Me.AddContentTemplate("Content", New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf BuildControlContent)))
+            Me.AddContentTemplate("Content", New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf __BuildControlContent)))
             Dim parser As IParserAccessor = ctrl
             parser.AddParsedSubObject(New LiteralControl(vbCrLf))
         End Sub
@@ -148,9 +148,9 @@ Namespace ASP
             MyBase.FrameworkInitialize()
             ' The resource pointer must be set before the tree is built, because every
             ' WriteUTF8ResourceString call reads from it by offset.
-            Me.SetStringResourcePointer(stringResource, 0)
-            BuildControlTree(Me)
-            Me.AddWrappedFileDependencies(fileDependencies)
+            Me.SetStringResourcePointer(__stringResource, 0)
+            __BuildControlTree(Me)
+            Me.AddWrappedFileDependencies(__fileDependencies)
         End Sub
 
         <DebuggerNonUserCode()>
