@@ -46,76 +46,76 @@ Namespace ASP
             __w.Write(ew_JsEncode2(AgentsDictionary.LanguageID.FldCaption))
             ' The integer check is skipped when the language field is rendered as a hidden input,
             ' so a hidden value is never rejected in the browser.
-            __w.Write(""");"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		elm = fobj.elements[""x"" + infix + ""_LanguageID""];"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		if (elm && elm.type != ""hidden"" && !ew_CheckInteger(elm.value)) // skip hidden field"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"			return ew_OnError(this, elm, """)
+            __w.Write(""");" & vbCrLf & "		elm = fobj.elements[""x"" + infix + ""_LanguageID""];" & vbCrLf & "		if (elm && elm.type != ""hidden"" && !ew_CheckInteger(elm.value)) // skip hidden field" & vbCrLf & "			return ew_OnError(this, elm, """)
             __w.Write(ew_JsEncode2(AgentsDictionary.LanguageID.FldErrMsg))
             ' An empty agent name fails with the required-field phrase followed by the field
             ' caption written next.
-            __w.Write(""");"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		elm = fobj.elements[""x"" + infix + ""_AgentName""];"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		if (elm && !ew_HasValue(elm))"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"			return ew_OnError(this, elm, ewLanguage.Phrase(""EnterRequiredField"") + "" - ")
+            __w.Write(""");" & vbCrLf & "		elm = fobj.elements[""x"" + infix + ""_AgentName""];" & vbCrLf & "		if (elm && !ew_HasValue(elm))" & vbCrLf & "			return ew_OnError(this, elm, ewLanguage.Phrase(""EnterRequiredField"") + "" - ")
             __w.Write(ew_JsEncode2(AgentsDictionary.AgentName.FldCaption))
             Me.WriteUTF8ResourceString(__w, 10081, 1117, True)
             ' This flag is what makes the checks written above run before the form is submitted.
-            __w.Write(""&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"AgentsDictionary_edit.ValidateRequired = true; // uses JavaScript validation"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+            __w.Write(vbCrLf & "AgentsDictionary_edit.ValidateRequired = true; // uses JavaScript validation" & vbCrLf)
             Me.WriteUTF8ResourceString(__w, 11198, 467, True)
             __w.Write(Language.Phrase("Edit"))
             __w.Write("&nbsp;")
             __w.Write(Language.Phrase("TblTypeVIEW"))
             __w.Write(AgentsDictionary.TableCaption)
-            __w.Write("</p>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<p class=""aspnetmaker""><a href=""")
+            __w.Write("</p>" & vbCrLf & "<p class=""aspnetmaker""><a href=""")
             __w.Write(AgentsDictionary.ReturnUrl)
             __w.Write(""">")
             __w.Write(Language.Phrase("GoBack"))
-            __w.Write("</a></p>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+            __w.Write("</a></p>" & vbCrLf)
             AgentsDictionary_edit.ShowPageHeader()
             AgentsDictionary_edit.ShowMessage()
             Me.WriteUTF8ResourceString(__w, 11665, 520, True)
             ' The agent id is HTML-encoded because it sits inside a quoted attribute value closed
             ' by the next write.
             __w.Write(ew_HtmlEncode(AgentsDictionary.AgentID.CurrentValue))
-            __w.Write(""" />"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+            __w.Write(""" />" & vbCrLf)
             ' Only visible fields get a row. If neither is visible, the table has no input rows,
             ' but the hidden keys and submit button are still written.
             If AgentsDictionary.LanguageID.Visible Then ' LanguageID
-                __w.Write(""&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"	<tr id=""r_LanguageID""")
+                __w.Write(vbCrLf & "	<tr id=""r_LanguageID""")
                 ' The same row attributes are applied to every row.
                 __w.Write(AgentsDictionary.RowAttributes)
-                __w.Write(">"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		<td class=""ewTableHeader"">")
+                __w.Write(">" & vbCrLf & "		<td class=""ewTableHeader"">")
                 __w.Write(AgentsDictionary.LanguageID.FldCaption)
                 __w.Write(Language.Phrase("FieldRequiredIndicator"))
-                __w.Write("</td>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		<td")
+                __w.Write("</td>" & vbCrLf & "		<td")
                 __w.Write(AgentsDictionary.LanguageID.CellAttributes)
-                __w.Write("><span id=""el_LanguageID"">"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<input type=""text"" name=""x_LanguageID"" id=""x_LanguageID"" size=""30"" value=""")
+                __w.Write("><span id=""el_LanguageID"">" & vbCrLf & "<input type=""text"" name=""x_LanguageID"" id=""x_LanguageID"" size=""30"" value=""")
                 __w.Write(AgentsDictionary.LanguageID.EditValue)
                 __w.Write("""")
                 __w.Write(AgentsDictionary.LanguageID.EditAttributes)
-                __w.Write(" />"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</span>")
+                __w.Write(" />" & vbCrLf & "</span>")
                 __w.Write(AgentsDictionary.LanguageID.CustomMsg)
-                __w.Write("</td>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"	</tr>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+                __w.Write("</td>" & vbCrLf & "	</tr>" & vbCrLf)
             End If
             If AgentsDictionary.AgentName.Visible Then ' AgentName
-                __w.Write(""&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"	<tr id=""r_AgentName""")
+                __w.Write(vbCrLf & "	<tr id=""r_AgentName""")
                 __w.Write(AgentsDictionary.RowAttributes)
-                __w.Write(">"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		<td class=""ewTableHeader"">")
+                __w.Write(">" & vbCrLf & "		<td class=""ewTableHeader"">")
                 __w.Write(AgentsDictionary.AgentName.FldCaption)
                 __w.Write(Language.Phrase("FieldRequiredIndicator"))
-                __w.Write("</td>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"		<td")
+                __w.Write("</td>" & vbCrLf & "		<td")
                 __w.Write(AgentsDictionary.AgentName.CellAttributes)
-                __w.Write("><span id=""el_AgentName"">"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<textarea name=""x_AgentName"" id=""x_AgentName"" cols=""35"" rows=""4""")
+                __w.Write("><span id=""el_AgentName"">" & vbCrLf & "<textarea name=""x_AgentName"" id=""x_AgentName"" cols=""35"" rows=""4""")
                 __w.Write(AgentsDictionary.AgentName.EditAttributes)
                 __w.Write(">")
                 __w.Write(AgentsDictionary.AgentName.EditValue)
-                __w.Write("</textarea>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</span>")
+                __w.Write("</textarea>" & vbCrLf & "</span>")
                 __w.Write(AgentsDictionary.AgentName.CustomMsg)
-                __w.Write("</td>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"	</tr>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+                __w.Write("</td>" & vbCrLf & "	</tr>" & vbCrLf)
             End If
             ' The dictionary id goes back in a hidden field so the post can find the entry being
             ' edited.
-            __w.Write(""&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</table>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</div>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</td></tr></table>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<input type=""hidden"" name=""x_DictionaryID"" id=""x_DictionaryID"" value=""")
+            __w.Write(vbCrLf & "</table>" & vbCrLf & "</div>" & vbCrLf & "</td></tr></table>" & vbCrLf & "<input type=""hidden"" name=""x_DictionaryID"" id=""x_DictionaryID"" value=""")
             __w.Write(ew_HtmlEncode(AgentsDictionary.DictionaryID.CurrentValue))
-            __w.Write(""" />"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<p />"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<input type=""submit"" name=""btnAction"" id=""btnAction"" value=""")
+            __w.Write(""" />" & vbCrLf & "<p />" & vbCrLf & "<input type=""submit"" name=""btnAction"" id=""btnAction"" value=""")
             __w.Write(ew_BtnCaption(Language.Phrase("EditBtn")))
-            __w.Write(""" />"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</form>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+            __w.Write(""" />" & vbCrLf & "</form>" & vbCrLf)
             AgentsDictionary_edit.ShowPageFooter()
-            __w.Write(""&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<script language=""JavaScript"" type=""text/javascript"">"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"<!--"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"// Write your table-specific startup script here"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"// document.write(""page loaded"");"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"//-->"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)&"</script>"&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10))
+            __w.Write(vbCrLf & "<script language=""JavaScript"" type=""text/javascript"">" & vbCrLf & "<!--" & vbCrLf & "// Write your table-specific startup script here" & vbCrLf & "// document.write(""page loaded"");" & vbCrLf & "//-->" & vbCrLf & "</script>" & vbCrLf)
         End Sub
         <System.Diagnostics.DebuggerNonUserCodeAttribute()> _
         Private Sub __BuildControlTree(ByVal __ctrl As AgentsDictionaryedit)
@@ -128,7 +128,7 @@ Namespace ASP
             ' have a placeholder with that id for it to appear.
             Me.AddContentTemplate("Content", New System.Web.UI.CompiledTemplateBuilder(AddressOf Me.__BuildControlContent))
             Dim __parser As System.Web.UI.IParserAccessor = __ctrl
-            __parser.AddParsedSubObject(New System.Web.UI.LiteralControl(""&Global.Microsoft.VisualBasic.ChrW(13)&Global.Microsoft.VisualBasic.ChrW(10)))
+            __parser.AddParsedSubObject(New System.Web.UI.LiteralControl(vbCrLf))
         End Sub
         <System.Diagnostics.DebuggerNonUserCodeAttribute()> _
         Protected Overrides Sub FrameworkInitialize()
