@@ -8,12 +8,12 @@ Partial Public Class ApplicationServicesedit
     Public ApplicationServices_edit As cApplicationServices_edit
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Page Init
+        ' Create page object
         ApplicationServices_edit = New cApplicationServices_edit(Me)
         ' CurrentPage is set before Page_Init and Page_Main run.
         CurrentPage = ApplicationServices_edit
 
-        ' Page Main
+        ' Page Init
         ApplicationServices_edit.Page_Init()
         ' Buffering must be on before any output, so that Page_Terminate can clear what was
         ' written and still redirect.
@@ -313,8 +313,8 @@ Partial Public Class ApplicationServicesedit
             ' Close connection
             Conn.Dispose()
             ' The table objects are disposed along with the connection, on every termination path.
-            ApplicationServices.Dispose() ' DN
-            Users.Dispose() ' DN
+            ApplicationServices.Dispose()
+            Users.Dispose()
             ' Go to url if specified
             If ew_NotEmpty(url) Then
                 ' Anything already written to the buffered response is dropped before redirecting.
@@ -545,7 +545,7 @@ Partial Public Class ApplicationServicesedit
                 ApplicationServices.ApplicationID.EditCustomAttributes = ""
                 sFilterWrk = "" ' if user chooses all options no need for where clause filter
                 ' Column positions matter. Position 0 holds the option value and position 1 the
-                ' display text, the same keys "0" and "1" that the placeholder row at 514 uses.
+                ' display text, the same keys "0" and "1" that the placeholder row below uses.
                 sSqlWrk = "SELECT [ApplicationID], [ApplicationName] AS [DispFld], '' AS [Disp2Fld], '' AS [Disp3Fld], '' AS [Disp4Fld], '' AS [SelectFilterFld] FROM [dbo].[Application]"
                 sWhereWrk = ""
                 If sFilterWrk <> "" Then

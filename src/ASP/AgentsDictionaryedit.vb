@@ -36,7 +36,7 @@ Namespace ASP
             __ctrl.SetRenderMethodDelegate(New System.Web.UI.RenderMethod(AddressOf Me.__RenderContent))
         End Sub
         Private Sub __RenderContent(ByVal __w As System.Web.UI.HtmlTextWriter, ByVal parameterContainer As System.Web.UI.Control)
-            ' Each pair is an offset and a length into the string resource set at 114, and the
+            ' Each pair is an offset and a length into the string resource set in FrameworkInitialize, and the
             ' blocks run back to back: 9217 + 864 = 10081, 10081 + 1117 = 11198, and 11198 + 467 =
             ' 11665. Editing the markup moves every later offset.
             Me.WriteUTF8ResourceString(__w, 9217, 864, True)
