@@ -75,8 +75,8 @@ ApplicationPhoto_edit.ShowMessage()
 <% emptywrk = True
 If ew_IsArrayList(ApplicationPhoto.ApplicationID.EditValue) Then
 	alwrk = ApplicationPhoto.ApplicationID.EditValue
-	For i9_appid As Integer = 0 To alwrk.Count - 1
-		odwrk = alwrk.Item(i9_appid)
+	For i As Integer = 0 To alwrk.Count - 1
+		odwrk = alwrk.Item(i)
 		If ew_SameStr(odwrk(0), ApplicationPhoto.ApplicationID.CurrentValue) Then
 			selwrk = " selected=""selected"""
 			emptywrk = False
